@@ -1,19 +1,21 @@
-' Stands in for a BASS.NET channel: a song decoded whole into 16-bit stereo samples, XM and IT
-' modules through libopenmpt, MP3 through NLayer and OGG through NVorbis. No sound goes out: while
-' it plays, the position advances with the clock.
+' Stands in for a BASS.NET channel: a song decoded whole into 16-bit stereo, XM and IT modules
+' through libopenmpt, MP3 through NLayer and OGG through NVorbis, of which its length and the peaks
+' of each block are kept. No sound goes out: while it plays, the position advances with the clock.
 Imports System.Runtime.InteropServices
 Imports NLayer
 Imports NVorbis
 
 Friend Class Channel
-    ''' <summary>Frames rendered at a time from a module; its order and row are kept per block.</summary>
-    Private Const BlockFrames As Integer = 1024
+    ''' <summary>Frames a block: peaks, and a module's order and row, are kept per block.</summary>
+    Private Const BlockFrames As Integer = 512
 
     Public ReadOnly Rate As Integer
     Public ReadOnly ModuleChannels As Integer
     Public ReadOnly Orders As Integer
     Public Volume As Integer = 100
-    Private ReadOnly samples As Short()
+    Private ReadOnly frames As Long
+    ''' <summary>Per block, the right peak in the high word and the left peak in the low word.</summary>
+    Private ReadOnly peaks As New List(Of Integer)
     Private ReadOnly orderRows As Integer()
     Private speed As Integer
     Private startPosition As Long
@@ -22,7 +24,15 @@ Friend Class Channel
     Private Sub New(rate As Integer, samples As Short(), Optional moduleChannels As Integer = 0, Optional orders As Integer = 0, Optional orderRows As Integer() = Nothing)
         Me.Rate = rate
         speed = rate
-        Me.samples = samples
+        frames = samples.Length \ 2
+        For block = 0 To (frames - 1) \ BlockFrames
+            Dim left, right As Integer
+            For i = block * BlockFrames To Math.Min(frames, (block + 1) * BlockFrames) - 1
+                left = Math.Max(left, Math.Abs(CInt(samples(2 * i))))
+                right = Math.Max(right, Math.Abs(CInt(samples(2 * i + 1))))
+            Next
+            peaks.Add(right << 16 Or left)
+        Next
         Me.ModuleChannels = moduleChannels
         Me.Orders = orders
         Me.orderRows = orderRows
@@ -31,7 +41,7 @@ Friend Class Channel
     ''' <summary>Bytes of 16-bit stereo.</summary>
     Public ReadOnly Property Length As Long
         Get
-            Return samples.LongLength * 2
+            Return frames * 4
         End Get
     End Property
 
@@ -68,17 +78,13 @@ Friend Class Channel
         speed = freq
     End Sub
 
-    ''' <summary>Peaks of the last 20 ms before the position, scaled by the volume: left in the low
-    ''' word, right in the high word; 0 while the channel isn't playing.</summary>
+    ''' <summary>The peaks of the block just before the position, scaled by the volume: left in the
+    ''' low word, right in the high word; 0 while the channel isn't playing.</summary>
     Public Function Level() As Integer
-        Dim frame = CInt(Position() \ 4)
+        Dim frame = Position() \ 4
         If Not clock.IsRunning Then Return 0
-        Dim left, right As Integer
-        For i = Math.Max(0, frame - Rate \ 50) To frame - 1
-            left = Math.Max(left, Math.Abs(CInt(samples(2 * i))))
-            right = Math.Max(right, Math.Abs(CInt(samples(2 * i + 1))))
-        Next
-        Return (right * Volume \ 100) << 16 Or left * Volume \ 100
+        Dim peak = peaks(CInt(Math.Max(0, frame - 1) \ BlockFrames))
+        Return ((peak >> 16 And &HFFFF) * Volume \ 100) << 16 Or (peak And &HFFFF) * Volume \ 100
     End Function
 
     Public Function OrderPosition() As Integer

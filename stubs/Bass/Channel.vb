@@ -57,7 +57,6 @@ Friend Class Channel
 
     Public Sub Play(restart As Boolean)
         If restart Then startPosition = 0
-        If startPosition >= Length Then startPosition = 0
         If Not clock.IsRunning Then clock.Restart()
     End Sub
 

@@ -1,6 +1,6 @@
 ' Stands in for BASS.NET (Un4seen.Bass), the audio library, which is not to be had here. Only the
 ' members that Form4 calls. Songs are decoded for real (see Channel); the sound device is a plain
-' stand-in and no sound goes out.
+' stand-in and no sound goes out. Form4 opens whole files, so offsets, lengths and flags go unused.
 
 Public Enum BASSInit
     BASS_DEVICE_DEFAULT = 0

@@ -306,6 +306,8 @@ Public Class Form4
     ''' </summary>
     Public Sub PlaySong(intOrder As Integer)
         Bass.BASS_ChannelStop(songHandle) ' Stop last playing song
+        Bass.BASS_MusicFree(songHandle) ' and free it, whether module or stream
+        Bass.BASS_StreamFree(songHandle)
         Dim fileText As String
         Dim node As XmlNode
         ' Requires a song element whose order attribute equals intOrder + 1, because intOrder

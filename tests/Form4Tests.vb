@@ -115,11 +115,15 @@ Public Class Form4Tests
 
     <Test>
     Public Sub NextAndPrevious_WrapAroundTheList()
+        Dim songHandle = GetType(Form4).GetField("songHandle", BindingFlags.NonPublic Or BindingFlags.Instance)
         ClickRow(3)
+        Dim stream = songHandle.GetValue(form)
         Raise(Find(Of PictureBox)("imgNext"), "OnClick", EventArgs.Empty)
         Assert.That(Text("lblNowPlaying"), [Is].EqualTo("Placeholder - Square dance"))
+        Dim [module] = songHandle.GetValue(form)
         Raise(Find(Of PictureBox)("imgPrevious"), "OnClick", EventArgs.Empty)
         Assert.That(Text("lblNowPlaying"), [Is].EqualTo("Placeholder - Triangle tide"))
+        Assert.That({Bass.BASS_ChannelGetLength(stream), Bass.BASS_ChannelGetLength([module])}, [Is].EqualTo({-1L, -1L}), "the songs left are freed")
     End Sub
 
     <Test>

@@ -61,6 +61,16 @@ Public Class Bass
         Return Add(Channel.FromStream(file))
     End Function
 
+    ''' <summary>Frees a module; a handle that is no module fails.</summary>
+    Public Shared Function BASS_MusicFree(handle As Integer) As Boolean
+        Return Free(handle, True)
+    End Function
+
+    ''' <summary>Frees a stream; a handle that is no stream fails.</summary>
+    Public Shared Function BASS_StreamFree(handle As Integer) As Boolean
+        Return Free(handle, False)
+    End Function
+
     ''' <summary>256 + n answers the volume of module channel n, or -1 past the last channel.</summary>
     Public Shared Function BASS_MusicGetAttribute(handle As Integer, attrib As Integer) As Integer
         Dim ch = Find(handle)
@@ -159,6 +169,15 @@ Public Class Bass
         Dim ch As Channel = Nothing
         lastError = If(channels.TryGetValue(handle, ch), BASSError.BASS_OK, BASSError.BASS_ERROR_HANDLE)
         Return ch
+    End Function
+
+    Private Shared Function Free(handle As Integer, isModule As Boolean) As Boolean
+        Dim ch = Find(handle)
+        If ch Is Nothing OrElse (ch.ModuleChannels > 0) <> isModule Then
+            lastError = BASSError.BASS_ERROR_HANDLE
+            Return False
+        End If
+        Return channels.Remove(handle)
     End Function
 
     Private Shared Function Fail(code As BASSError) As Integer

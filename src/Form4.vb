@@ -373,8 +373,8 @@ Public Class Form4
             scrollerX = Me.Width
             blnStopped = False
 
-            ' Volume -1 and pan -101 leave those settings as they are.
-            Bass.BASS_ChannelSetAttributes(songHandle, 44100, -1, -101)
+            ' Frequency -1, volume -1 and pan -101 leave those settings as they are.
+            Bass.BASS_ChannelSetAttributes(songHandle, -1, -1, -101)
             Bass.BASS_ChannelPlay(songHandle, False)
         End If
     End Sub
@@ -536,9 +536,9 @@ Public Class Form4
         If Not songHandle = Nothing And Not songHandle = Nothing Then
             ' Volume drops to 0 while repositioning and is set to 100 afterwards. The Single
             ' overload of SetPosition takes seconds, which is the trackbar's unit.
-            Bass.BASS_ChannelSetAttributes(songHandle, 44100, 0, -101)
+            Bass.BASS_ChannelSetAttributes(songHandle, -1, 0, -101)
             Bass.BASS_ChannelSetPosition(songHandle, CSng(TrackBar1.Value))
-            Bass.BASS_ChannelSetAttributes(songHandle, 44100, 100, -101)
+            Bass.BASS_ChannelSetAttributes(songHandle, -1, 100, -101)
         End If
         GetTimeElapsed()
     End Sub

@@ -66,7 +66,7 @@ Public Class Form4Tests
     Public Sub PlayTime_CountsAndTheLastSongIsFollowedByTheFirst()
         ClickRow(3)
         Pump(2100)
-        Assert.That(Text("lblPlayTime"), Does.Match("^00:0[12]$"))
+        Assert.That(Text("lblPlayTime"), Does.Match("^00:0[12]$"), "tide.ogg, at 22050 Hz, plays at its own rate")
         Dim clock = Stopwatch.StartNew
         While Text("lblNowPlaying") = "Placeholder - Triangle tide" And clock.ElapsedMilliseconds < 6000
             Pump(50)
@@ -162,6 +162,11 @@ Public Class Form4Tests
         Assert.That(form.GetTimeElapsed(), [Is].EqualTo("00:04"))
         Pump(100)
         Assert.That(Text("lblOrder"), [Is].EqualTo("order 2/3"))
+        form.PlaySong(3)
+        trackbar.Value = 1
+        Raise(trackbar, "OnScroll", EventArgs.Empty)
+        Pump(1100)
+        Assert.That(form.GetTimeElapsed(), [Is].EqualTo("00:02"), "a 22050 Hz stream goes on at its own rate")
     End Sub
 
     <Test>

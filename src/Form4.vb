@@ -330,6 +330,7 @@ Public Class Form4
                 songHandle = Bass.BASS_StreamCreateFile(fileText, 0, 0, fl)
                 fmt = FileFormat.MusicStream
             Case Else
+                songHandle = Nothing
                 fmt = FileFormat.None
         End Select
 
@@ -427,6 +428,7 @@ Public Class Form4
             Next
             .Dispose()
         End With
+        bmp.Dispose()
         Return bmp3
     End Function
 
@@ -580,7 +582,7 @@ Public Class Form4
         ' first Escape shows the credits; the second, once outro is set, starts the fade.
         If e.KeyCode = Keys.Escape Then
             If outro Then
-                If Not songHandle = Nothing And Not songHandle = Nothing Then
+                If Not songHandle = Nothing And Not songHandle = Nothing And Not Timer3.Enabled Then
                     Panel1.Visible = False
                     Me.Opacity = 0.99
                     Timer3.Interval = 10
@@ -668,6 +670,7 @@ Public Class Form4
         DisplayLabel("Music", fcp, Brushes.LightBlue, 106, pnlCredits)
         DisplayLabel("Quartz, Rvd, Pixelduke, Tidal and Zorn of Vortex Sound Crew", fo, Brushes.White, 116, pnlCredits)
         DisplayLabel("and guests Lumen, Kestrel and Wobbler", fo, Brushes.White, 128, pnlCredits)
+        fo.Dispose()
     End Sub
 
     Public Sub DisplayLabel(text As String, font As Font, foreColor As Brush, yPos As Integer, parent As Control)
@@ -680,6 +683,7 @@ Public Class Form4
         ' text.
         g.DrawString(text, font, Brushes.Black, (parent.Width - stringLength) / 2 + 1, yPos + 1)
         g.DrawString(text, font, foreColor, (parent.Width - stringLength) / 2, yPos)
+        g.Dispose()
 
     End Sub
 

@@ -150,7 +150,7 @@ Public Class Form4
 
         ' PlaySong and Credits set bmpScrollText before blnStopped turns False, so it exists
         ' whenever this branch runs.
-        If Not songHandle = Nothing And Not songHandle = Nothing And Not blnStopped Then
+        If Not songHandle = Nothing And Not blnStopped Then
             'update scroller, from right to left
             scrollerX -= 1
             ' Wraps once the text's right edge has passed x = 0. Example: a 40-character text is
@@ -177,7 +177,7 @@ Public Class Form4
     End Sub
 
     Private Sub PictureBox1_Paint(sender As Object, e As PaintEventArgs) Handles PictureBox1.Paint
-        If Not songHandle = Nothing And Not songHandle = Nothing And Not blnStopped Then
+        If Not songHandle = Nothing And Not blnStopped Then
             Dim levelLeft As Integer
             Dim levelRight As Integer
             Dim level As Integer = Bass.BASS_ChannelGetLevel(songHandle)
@@ -272,7 +272,7 @@ Public Class Form4
         Dim order As Integer = sender.Location.Y
         Dim highlight As Object = (order - 3) / 10
         ' Keeps the playing row highlighted after the pointer leaves it.
-        If highlight = intOrder And Not songHandle = Nothing And Not songHandle = Nothing Then
+        If highlight = intOrder And Not songHandle = Nothing Then
             lbl.BackColor = Color.FromArgb(20, 80, 104)
         Else
             lbl.BackColor = Color.Transparent
@@ -472,7 +472,7 @@ Public Class Form4
 
     Private Sub imgStop_Click(sender As Object, e As EventArgs) Handles imgStop.Click
 
-        If Not songHandle = Nothing And Not songHandle = Nothing Then
+        If Not songHandle = Nothing Then
             Bass.BASS_ChannelStop(songHandle)
             Bass.BASS_ChannelSetPosition(songHandle, 0)
             TrackBar1.Value = 0
@@ -489,7 +489,7 @@ Public Class Form4
     End Sub
 
     Private Sub Timer1_Tick(sender As Object, e As EventArgs)
-        If Not songHandle = Nothing And Not songHandle = Nothing Then
+        If Not songHandle = Nothing Then
             lblPlayTime.Text = GetTimeElapsed()
             ' On a one-second tick, the next song can start up to a second after the end.
             If Bass.BASS_ChannelGetPosition(songHandle) >= bytelen And Not blnStopped Then
@@ -505,7 +505,7 @@ Public Class Form4
             ' The low word of the order position is the current order index.
             lblOrder.Text = "order " & Utils.LowWord32(Bass.BASS_MusicGetOrderPosition(songHandle)) & "/" & Bass.BASS_MusicGetOrders(songHandle)
         End If
-        If Not songHandle = Nothing And Not songHandle = Nothing And Not blnStopped Then
+        If Not songHandle = Nothing And Not blnStopped Then
 
             If pnlPlayer.Visible = True Then
                 Try
@@ -535,7 +535,7 @@ Public Class Form4
     End Sub
 
     Private Sub TrackBar1_Scroll(sender As Object, e As EventArgs) Handles TrackBar1.Scroll
-        If Not songHandle = Nothing And Not songHandle = Nothing Then
+        If Not songHandle = Nothing Then
             ' Volume drops to 0 while repositioning and is set to 100 afterwards. The Single
             ' overload of SetPosition takes seconds, which is the trackbar's unit.
             Bass.BASS_ChannelSetAttributes(songHandle, -1, 0, -101)
@@ -582,7 +582,7 @@ Public Class Form4
         ' first Escape shows the credits; the second, once outro is set, starts the fade.
         If e.KeyCode = Keys.Escape Then
             If outro Then
-                If Not songHandle = Nothing And Not songHandle = Nothing And Not Timer3.Enabled Then
+                If Not songHandle = Nothing And Not Timer3.Enabled Then
                     Panel1.Visible = False
                     Me.Opacity = 0.99
                     Timer3.Interval = 10
@@ -596,7 +596,7 @@ Public Class Form4
     End Sub
 
     Private Sub Form4_FormClosing(sender As Object, e As FormClosingEventArgs) Handles MyBase.FormClosing
-        If Not songHandle = Nothing And Not songHandle = Nothing Then
+        If Not songHandle = Nothing Then
             Bass.BASS_ChannelStop(songHandle) ' Stop last playing song
         End If
         Bass.BASS_Free()

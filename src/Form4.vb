@@ -58,8 +58,8 @@ Public Class Form4
         None
     End Enum
 
-    Dim Timer1 As New BASSTimer()
-    Dim Timer3 As New BASSTimer()
+    Dim playTimer As New BASSTimer()
+    Dim fadeTimer As New BASSTimer()
     Dim outro As Boolean = False
 
     Private Sub Form4_Load(sender As Object, e As EventArgs) Handles MyBase.Load
@@ -128,9 +128,9 @@ Public Class Form4
             Me.Close()
         End If
 
-        Timer1.Interval = 1000
-        AddHandler Timer1.Tick, AddressOf Timer1_Tick
-        Timer1.Start()
+        playTimer.Interval = 1000
+        AddHandler playTimer.Tick, AddressOf playTimer_Tick
+        playTimer.Start()
 
         Dim displayTimer As System.Timers.Timer
         displayTimer = New System.Timers.Timer
@@ -139,7 +139,7 @@ Public Class Form4
         ' controls. Every 10 ms it invalidates Panel1 and PictureBox1, and each Panel1 paint moves
         ' the scroller one pixel.
         displayTimer.SynchronizingObject = Panel1
-        AddHandler displayTimer.Elapsed, AddressOf Timer2_Tick
+        AddHandler displayTimer.Elapsed, AddressOf displayTimer_Elapsed
         displayTimer.Enabled = True
         GC.KeepAlive(displayTimer)
 
@@ -477,7 +477,7 @@ Public Class Form4
             Bass.BASS_ChannelSetPosition(songHandle, 0)
             TrackBar1.Value = 0
             lblPlayTime.Text = "00:00"
-            ' Setting fmt to None stops Timer2 from updating the order label.
+            ' Setting fmt to None stops displayTimer_Elapsed from updating the order label.
             fmt = FileFormat.None
             blnStopped = True
         End If
@@ -488,7 +488,7 @@ Public Class Form4
         PlaySong(intOrder)
     End Sub
 
-    Private Sub Timer1_Tick(sender As Object, e As EventArgs)
+    Private Sub playTimer_Tick(sender As Object, e As EventArgs)
         If Not songHandle = Nothing Then
             lblPlayTime.Text = GetTimeElapsed()
             ' On a one-second tick, the next song can start up to a second after the end.
@@ -500,7 +500,7 @@ Public Class Form4
         End If
     End Sub
 
-    Private Sub Timer2_Tick(sender As Object, e As System.Timers.ElapsedEventArgs)
+    Private Sub displayTimer_Elapsed(sender As Object, e As System.Timers.ElapsedEventArgs)
         If fmt = FileFormat.MusicModule Then
             ' The low word of the order position is the current order index.
             lblOrder.Text = "order " & Utils.LowWord32(Bass.BASS_MusicGetOrderPosition(songHandle)) & "/" & Bass.BASS_MusicGetOrders(songHandle)
@@ -582,12 +582,12 @@ Public Class Form4
         ' first Escape shows the credits; the second, once outro is set, starts the fade.
         If e.KeyCode = Keys.Escape Then
             If outro Then
-                If Not songHandle = Nothing And Not Timer3.Enabled Then
+                If Not songHandle = Nothing And Not fadeTimer.Enabled Then
                     Panel1.Visible = False
                     Me.Opacity = 0.99
-                    Timer3.Interval = 10
-                    AddHandler Timer3.Tick, AddressOf Timer3_Tick
-                    Timer3.Start()
+                    fadeTimer.Interval = 10
+                    AddHandler fadeTimer.Tick, AddressOf fadeTimer_Tick
+                    fadeTimer.Start()
                 End If
             Else
                 Credits()
@@ -602,7 +602,7 @@ Public Class Form4
         Bass.BASS_Free()
     End Sub
 
-    Private Sub Timer3_Tick(sender As Object, e As EventArgs)
+    Private Sub fadeTimer_Tick(sender As Object, e As EventArgs)
         If Not Me.Opacity <= 0 Then
             ' Each 10 ms tick lowers opacity by 0.01 and volume by 1. Starting from 0.99 and 100,
             ' the fade takes about 99 ticks, roughly one second.
@@ -611,7 +611,7 @@ Public Class Form4
             vol -= 1
             Bass.BASS_ChannelSetAttributes(songHandle, 44100, vol, -101)
         Else
-            Timer3.Stop()
+            fadeTimer.Stop()
             Bass.BASS_ChannelStop(songHandle) ' Stop last playing song
             Bass.BASS_Free()
             Application.Exit()
@@ -636,8 +636,8 @@ Public Class Form4
         Panel1.Visible = True
         ' Panel1 is brought above pnlCredits so the scroller still draws on top.
         Panel1.BringToFront()
-        ' Stopping Timer1 keeps the end of the credits tune from calling PlayNextSong.
-        Timer1.Stop()
+        ' Stopping playTimer keeps the end of the credits tune from calling PlayNextSong.
+        playTimer.Stop()
         Dim fil = "data/music/endtune.it"
         Bass.BASS_ChannelStop(songHandle) ' Stop last playing song
         Dim fl As Integer

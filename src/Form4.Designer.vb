@@ -21,7 +21,7 @@ Partial Class Form4
     Private Sub InitializeComponent()
         Me.ImageTop = New System.Windows.Forms.PictureBox()
         Me.BottomPanel = New System.Windows.Forms.Panel()
-        Me.Panel1 = New System.Windows.Forms.PictureBox()
+        Me.imgScroller = New System.Windows.Forms.PictureBox()
         Me.pnlButtons = New System.Windows.Forms.Panel()
         Me.imgStop = New System.Windows.Forms.PictureBox()
         Me.imgPlayPause = New System.Windows.Forms.PictureBox()
@@ -40,7 +40,7 @@ Partial Class Form4
         Me.pnlTracklist = New System.Windows.Forms.Panel()
         CType(Me.ImageTop, System.ComponentModel.ISupportInitialize).BeginInit()
         Me.BottomPanel.SuspendLayout()
-        CType(Me.Panel1, System.ComponentModel.ISupportInitialize).BeginInit()
+        CType(Me.imgScroller, System.ComponentModel.ISupportInitialize).BeginInit()
         Me.pnlButtons.SuspendLayout()
         CType(Me.imgStop, System.ComponentModel.ISupportInitialize).BeginInit()
         CType(Me.imgPlayPause, System.ComponentModel.ISupportInitialize).BeginInit()
@@ -62,7 +62,7 @@ Partial Class Form4
         '
         'BottomPanel
         '
-        Me.BottomPanel.Controls.Add(Me.Panel1)
+        Me.BottomPanel.Controls.Add(Me.imgScroller)
         Me.BottomPanel.Controls.Add(Me.pnlButtons)
         Me.BottomPanel.Controls.Add(Me.pnlPlayer)
         Me.BottomPanel.Controls.Add(Me.pnlTracklist)
@@ -71,15 +71,15 @@ Partial Class Form4
         Me.BottomPanel.Size = New System.Drawing.Size(794, 197)
         Me.BottomPanel.TabIndex = 1
         '
-        'Panel1
+        'imgScroller
         '
-        Me.Panel1.BackColor = System.Drawing.Color.Transparent
-        Me.Panel1.Location = New System.Drawing.Point(0, 160)
-        Me.Panel1.Margin = New System.Windows.Forms.Padding(0)
-        Me.Panel1.Name = "Panel1"
-        Me.Panel1.Size = New System.Drawing.Size(800, 16)
-        Me.Panel1.TabIndex = 3
-        Me.Panel1.TabStop = False
+        Me.imgScroller.BackColor = System.Drawing.Color.Transparent
+        Me.imgScroller.Location = New System.Drawing.Point(0, 160)
+        Me.imgScroller.Margin = New System.Windows.Forms.Padding(0)
+        Me.imgScroller.Name = "imgScroller"
+        Me.imgScroller.Size = New System.Drawing.Size(800, 16)
+        Me.imgScroller.TabIndex = 3
+        Me.imgScroller.TabStop = False
         '
         'pnlButtons
         '
@@ -256,7 +256,7 @@ Partial Class Form4
         Me.Text = "Bits 'n' Pieces by Vortex Sound Crew"
         CType(Me.ImageTop, System.ComponentModel.ISupportInitialize).EndInit()
         Me.BottomPanel.ResumeLayout(False)
-        CType(Me.Panel1, System.ComponentModel.ISupportInitialize).EndInit()
+        CType(Me.imgScroller, System.ComponentModel.ISupportInitialize).EndInit()
         Me.pnlButtons.ResumeLayout(False)
         CType(Me.imgStop, System.ComponentModel.ISupportInitialize).EndInit()
         CType(Me.imgPlayPause, System.ComponentModel.ISupportInitialize).EndInit()
@@ -286,6 +286,6 @@ Partial Class Form4
     Friend WithEvents lblTrackNumber As System.Windows.Forms.Label
     Friend WithEvents lblOrder As System.Windows.Forms.Label
     Friend WithEvents TrackBar1 As System.Windows.Forms.TrackBar
-    Friend WithEvents Panel1 As System.Windows.Forms.PictureBox
+    Friend WithEvents imgScroller As System.Windows.Forms.PictureBox
     Friend WithEvents PictureBox1 As System.Windows.Forms.PictureBox
 End Class

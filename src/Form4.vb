@@ -136,9 +136,9 @@ Public Class Form4
         displayTimer = New System.Timers.Timer
         displayTimer.Interval = 10
         ' With SynchronizingObject set, Elapsed runs on the UI thread, so the handler can touch
-        ' controls. Every 10 ms it invalidates Panel1 and PictureBox1, and each Panel1 paint moves
-        ' the scroller one pixel.
-        displayTimer.SynchronizingObject = Panel1
+        ' controls. Every 10 ms it invalidates imgScroller and PictureBox1, and each imgScroller paint
+        ' moves the scroller one pixel.
+        displayTimer.SynchronizingObject = imgScroller
         AddHandler displayTimer.Elapsed, AddressOf displayTimer_Elapsed
         displayTimer.Enabled = True
         GC.KeepAlive(displayTimer)
@@ -146,7 +146,7 @@ Public Class Form4
     End Sub
 
     Dim bmpLevelTick As Bitmap
-    Private Sub Panel1_Paint(sender As Object, e As PaintEventArgs) Handles Panel1.Paint
+    Private Sub imgScroller_Paint(sender As Object, e As PaintEventArgs) Handles imgScroller.Paint
 
         ' PlaySong and Credits set bmpScrollText before blnStopped turns False, so it exists
         ' whenever this branch runs.
@@ -163,7 +163,7 @@ Public Class Form4
             src = GDI.CreateCompatibleDC(tgt)
             bmpGDI = bmpScrollText.GetHbitmap(Color.Black)
             orig = GDI.SelectObject(src, bmpGDI)
-            ' Blits one 16-pixel-high strip, matching the 16x16 font cells and Panel1's height.
+            ' Blits one 16-pixel-high strip, matching the 16x16 font cells and imgScroller's height.
             ' GetHbitmap fills transparent pixels with black because BitBlt copies no alpha.
             GDI.BitBlt(tgt, scrollerX, 0, bmpScrollText.Width, 16, src, 0, 0, GDI.TernaryRasterOperations.SRCCOPY)
             ' The bitmap must be selected out of the memory DC before it can be deleted.
@@ -519,8 +519,8 @@ Public Class Form4
                 TrackBar1.Value = 0
             End If
         End If
-        If Panel1.Visible Then
-            Panel1.Invalidate()
+        If imgScroller.Visible Then
+            imgScroller.Invalidate()
             PictureBox1.Invalidate()
         End If
     End Sub
@@ -583,7 +583,7 @@ Public Class Form4
         If e.KeyCode = Keys.Escape Then
             If outro Then
                 If Not songHandle = Nothing And Not fadeTimer.Enabled Then
-                    Panel1.Visible = False
+                    imgScroller.Visible = False
                     Me.Opacity = 0.99
                     fadeTimer.Interval = 10
                     AddHandler fadeTimer.Tick, AddressOf fadeTimer_Tick
@@ -624,7 +624,7 @@ Public Class Form4
         pnlTracklist.Visible = False
         pnlButtons.Visible = False
         pnlPlayer.Visible = False
-        Panel1.Visible = False
+        imgScroller.Visible = False
         pnlCredits.Width = 776
         pnlCredits.Height = 146
         pnlCredits.BackgroundImage = Image.FromFile("data/gfx/frame_credits.png")
@@ -633,9 +633,9 @@ Public Class Form4
         pnlCredits.Left = (BottomPanel.Width - 776) / 2   'Center the panel
         AddHandler pnlCredits.Paint, New PaintEventHandler(AddressOf pnlCredits_Paint)
         BottomPanel.Controls.Add(pnlCredits)
-        Panel1.Visible = True
-        ' Panel1 is brought above pnlCredits so the scroller still draws on top.
-        Panel1.BringToFront()
+        imgScroller.Visible = True
+        ' imgScroller is brought above pnlCredits so the scroller still draws on top.
+        imgScroller.BringToFront()
         ' Stopping playTimer keeps the end of the credits tune from calling PlayNextSong.
         playTimer.Stop()
         Dim fil = "data/music/endtune.it"

@@ -88,14 +88,14 @@ Public Class Form4Tests
         WithNumberedStrips(
             Sub()
                 form.PlaySong(0)
-                Dim panel = Find(Of PictureBox)("Panel1")
-                Dim edges = Enumerable.Range(0, 3000).Select(Function(i) ScrollerEdge(panel)).ToList
-                Dim first = edges.FindIndex(Function(x) x < panel.Width)
-                Assert.That(edges(first), [Is].GreaterThan(panel.Width - 20), "enters at the right")
+                Dim scroller = Find(Of PictureBox)("imgScroller")
+                Dim edges = Enumerable.Range(0, 3000).Select(Function(i) ScrollerEdge(scroller)).ToList
+                Dim first = edges.FindIndex(Function(x) x < scroller.Width)
+                Assert.That(edges(first), [Is].GreaterThan(scroller.Width - 20), "enters at the right")
                 Assert.That(edges(first + 100), [Is].EqualTo(edges(first) - 100), "one pixel a paint, leftward")
-                Dim gone = edges.FindIndex(edges.IndexOf(0), Function(x) x = panel.Width)
+                Dim gone = edges.FindIndex(edges.IndexOf(0), Function(x) x = scroller.Width)
                 Assert.That(gone, [Is].GreaterThan(0), "the text leaves at the left")
-                Assert.That(edges.Skip(gone).Take(20).Any(Function(x) x > panel.Width - 20 And x < panel.Width), "and comes in again at the right")
+                Assert.That(edges.Skip(gone).Take(20).Any(Function(x) x > scroller.Width - 20 And x < scroller.Width), "and comes in again at the right")
             End Sub)
     End Sub
 
@@ -188,7 +188,7 @@ Public Class Form4Tests
         Dim shown = Text("lblPlayTime")
         Raise(form, "OnKeyDown", New KeyEventArgs(Keys.Escape))
         Assert.That(Find(Of Panel)("pnlTracklist").Visible Or Find(Of Panel)("pnlPlayer").Visible Or Find(Of Panel)("pnlButtons").Visible, [Is].False)
-        Assert.That(Find(Of PictureBox)("Panel1").Visible, [Is].True)
+        Assert.That(Find(Of PictureBox)("imgScroller").Visible, [Is].True)
         Assert.That(Find(Of Panel)("BottomPanel").Controls.OfType(Of Panel).Any(Function(p) p.Visible And p.BackgroundImage IsNot Nothing And p.Width = 776))
         Pump(1300)
         Assert.That(Text("lblOrder"), [Is].EqualTo("order 0/4"), "endtune.it, with four orders, plays")
@@ -283,16 +283,16 @@ Public Class Form4Tests
         Return bmp
     End Function
 
-    ''' <summary>Paints Panel1 once and returns the left edge of the scroller's text, drawn from
-    ''' numbered strips, or the panel's width when none of it shows.</summary>
-    Private Shared Function ScrollerEdge(panel As Control) As Integer
-        Using bmp = Snapshot(panel)
+    ''' <summary>Paints imgScroller once and returns the left edge of the scroller's text, drawn from
+    ''' numbered strips, or the scroller's width when none of it shows.</summary>
+    Private Shared Function ScrollerEdge(scroller As Control) As Integer
+        Using bmp = Snapshot(scroller)
             For x = 0 To bmp.Width - 1
                 Dim pixel = bmp.GetPixel(x, 8)
                 If pixel.A = 255 And pixel.G = 0 And pixel.B = 0 Then Return x
             Next
         End Using
-        Return panel.Width
+        Return scroller.Width
     End Function
 
     ''' <summary>Runs the action with font strips whose cell i is filled with the colour (i, 0, 0)

@@ -270,7 +270,7 @@ Public Class Form4
         Dim lbl As LinkLabel
         lbl = sender
         Dim order As Integer = sender.Location.Y
-        Dim highlight As Object = (order - 3) / 10
+        Dim highlight As Integer = (order - 3) / 10
         ' Keeps the playing row highlighted after the pointer leaves it.
         If highlight = intOrder And Not songHandle = Nothing Then
             lbl.BackColor = Color.FromArgb(20, 80, 104)
@@ -359,9 +359,8 @@ Public Class Form4
             Dim ts As Integer = Bass.BASS_ChannelBytes2Seconds(songHandle, bytelen)
             Dim m As Integer = Math.Floor(ts / 60)
             Dim min As String = m.ToString
-            Dim s As Integer = Math.Floor(ts) - min * 60
+            Dim s As Integer = ts - m * 60
             Dim sec As String = s.ToString
-            Dim hr As String = ""
             If Len(sec) < 2 Then
                 sec = "0" & sec
             End If
@@ -402,7 +401,6 @@ Public Class Form4
                 fontpath = "data/kromasky_16x16.png"
                 strMap = {" ", "!", Chr(34), "©", "*", "%", "-", "'", "(", ")", "_", "+", ",", "=", ".", "/", "0", "1", "2", "3", "4", "5", "6", "7", "8", "9", ":", ";", "<", "|", ">", "?", "@", "A", "B", "C", "D", "E", "F", "G", "H", "I", "J", "K", "L", "M", "N", "O", "P", "Q", "R", "S", "T", "U", "V", "W", "X", "Y", "Z"}
         End Select
-        Dim offset As Integer
         Dim charPos As New Dictionary(Of String, Integer)
         For i As Integer = 0 To strMap.Length - 1
             ' A glyph's x offset in the font strip is its index times the cell width. In Kromasky,
@@ -437,7 +435,7 @@ Public Class Form4
             Dim eSeconds As Long = CLng(Bass.BASS_ChannelBytes2Seconds(songHandle, Bass.BASS_ChannelGetPosition(songHandle)))
             ' Mod 3600 drops whole hours. Example: 3725 s becomes 125 s and shows as "02:05".
             Dim intMinutes As Integer = Int((eSeconds Mod 3600) / 60)
-            Dim intSeconds As Integer = CInt(Int(eSeconds Mod 3600 Mod 60))
+            Dim intSeconds As Integer = CInt(eSeconds Mod 3600 Mod 60)
             Dim strMinutes As String = ""
             Dim strSeconds As String = ""
 
@@ -630,7 +628,7 @@ Public Class Form4
         pnlCredits.BackgroundImage = Image.FromFile("data/gfx/frame_credits.png")
         pnlCredits.Top = 0
         ' (794 - 776) / 2 leaves 9 pixels on each side.
-        pnlCredits.Left = (BottomPanel.Width - 776) / 2   'Center the panel
+        pnlCredits.Left = (BottomPanel.Width - pnlCredits.Width) / 2   'Center the panel
         AddHandler pnlCredits.Paint, New PaintEventHandler(AddressOf pnlCredits_Paint)
         BottomPanel.Controls.Add(pnlCredits)
         imgScroller.Visible = True

@@ -252,10 +252,10 @@ Public Class Form4
     End Sub
 
     Public Sub lblSong_Click(sender As Object, e As MouseEventArgs)
-        Dim order As Integer = sender.Location.Y
+        Dim y As Integer = sender.Location.Y
         ' Rows sit at Y = c * 10 + 3, so Y = 23 gives row 2. PlaySong turns that row into order
         ' attribute 3.
-        intOrder = (order - 3) / 10
+        intOrder = (y - 3) / 10
         PlaySong(intOrder)
     End Sub
 
@@ -269,8 +269,8 @@ Public Class Form4
     Public Sub lblSong_MouseLeave(sender As Object, e As EventArgs)
         Dim lbl As LinkLabel
         lbl = sender
-        Dim order As Integer = sender.Location.Y
-        Dim highlight As Integer = (order - 3) / 10
+        Dim y As Integer = sender.Location.Y
+        Dim highlight As Integer = (y - 3) / 10
         ' Keeps the playing row highlighted after the pointer leaves it.
         If highlight = intOrder And Not songHandle = Nothing Then
             lbl.BackColor = Color.FromArgb(20, 80, 104)
@@ -409,10 +409,10 @@ Public Class Form4
             charPos.Add(strMap(i), i * w)
         Next
 
-        Dim bmp2 As Bitmap
-        Dim bmp3 As Bitmap = New Bitmap(Len(strText) * w, h, PixelFormat.Format32bppPArgb)
+        Dim bmpGlyph As Bitmap
+        Dim bmpText As Bitmap = New Bitmap(Len(strText) * w, h, PixelFormat.Format32bppPArgb)
         Dim bmp As Bitmap = Bitmap.FromFile(fontpath)
-        Dim g As Graphics = Graphics.FromImage(bmp3)
+        Dim g As Graphics = Graphics.FromImage(bmpText)
         With g
             For x As Integer = 0 To Len(strText) - 1
                 Dim c As String = UCase(Mid(strText, x + 1, 1))
@@ -420,14 +420,14 @@ Public Class Form4
                 ' throws KeyNotFoundException. strText must also be non-empty, since the bitmap
                 ' width is Len(strText) * 16.
                 Dim charPosX As Integer = charPos(c)
-                bmp2 = bmp.Clone(New Rectangle(charPosX, 0, w, h), PixelFormat.DontCare)
-                .DrawImage(bmp2, x * w, 0)
-                bmp2.Dispose()
+                bmpGlyph = bmp.Clone(New Rectangle(charPosX, 0, w, h), PixelFormat.DontCare)
+                .DrawImage(bmpGlyph, x * w, 0)
+                bmpGlyph.Dispose()
             Next
             .Dispose()
         End With
         bmp.Dispose()
-        Return bmp3
+        Return bmpText
     End Function
 
     Public Function GetTimeElapsed() As String

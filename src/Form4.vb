@@ -657,18 +657,18 @@ Public Class Form4
     End Sub
 
     Private Sub pnlCredits_Paint(sender As Object, e As PaintEventArgs)
-        Dim fo = New Font("Arial", 12, FontStyle.Regular, GraphicsUnit.Pixel)
-        Dim fcp = CustomFonts.GameGirl6pt
-        DisplayLabel("Code", fcp, Brushes.White, 4, pnlCredits)
-        DisplayLabel("Quartz", fo, Brushes.White, 14, pnlCredits)
-        DisplayLabel("Graphics", fcp, Brushes.LightBlue, 38, pnlCredits)
-        DisplayLabel("Lumen", fo, Brushes.White, 48, pnlCredits)
-        DisplayLabel("Misc support", fcp, Brushes.LightBlue, 72, pnlCredits)
-        DisplayLabel("Pixelduke", fo, Brushes.White, 82, pnlCredits)
-        DisplayLabel("Music", fcp, Brushes.LightBlue, 106, pnlCredits)
-        DisplayLabel("Quartz, Rvd, Pixelduke, Tidal and Zorn of Vortex Sound Crew", fo, Brushes.White, 116, pnlCredits)
-        DisplayLabel("and guests Lumen, Kestrel and Wobbler", fo, Brushes.White, 128, pnlCredits)
-        fo.Dispose()
+        Dim nameFont = New Font("Arial", 12, FontStyle.Regular, GraphicsUnit.Pixel)
+        Dim headingFont = CustomFonts.GameGirl6pt
+        DisplayLabel("Code", headingFont, Brushes.White, 4, pnlCredits)
+        DisplayLabel("Quartz", nameFont, Brushes.White, 14, pnlCredits)
+        DisplayLabel("Graphics", headingFont, Brushes.LightBlue, 38, pnlCredits)
+        DisplayLabel("Lumen", nameFont, Brushes.White, 48, pnlCredits)
+        DisplayLabel("Misc support", headingFont, Brushes.LightBlue, 72, pnlCredits)
+        DisplayLabel("Pixelduke", nameFont, Brushes.White, 82, pnlCredits)
+        DisplayLabel("Music", headingFont, Brushes.LightBlue, 106, pnlCredits)
+        DisplayLabel("Quartz, Rvd, Pixelduke, Tidal and Zorn of Vortex Sound Crew", nameFont, Brushes.White, 116, pnlCredits)
+        DisplayLabel("and guests Lumen, Kestrel and Wobbler", nameFont, Brushes.White, 128, pnlCredits)
+        nameFont.Dispose()
     End Sub
 
     Public Sub DisplayLabel(text As String, font As Font, foreColor As Brush, yPos As Integer, parent As Control)
